@@ -5,7 +5,7 @@ Imports System.Text
 
 Imports GHA = Grasshopper.GUI.Script
 Imports GOO = Grasshopper.Kernel.Types
-Imports GH_IO = Grasshopper.GUI.HTML
+Imports GH_HTML = Grasshopper.GUI.HTML
 
 Namespace ScriptComponents
 
@@ -350,7 +350,7 @@ Namespace ScriptComponents
                          "<a href=""http://en.wikipedia.org/wiki/Common_Language_Runtime"" target=""_blank"">CLR</a> compiler that ships with the DotNET framework. " &
                          "This assembly exists purely in the memory of the computer and will not be unloaded until Rhino exits."
 
-      Dim doc = New GH_IO.GH_HtmlFormatter() With {.Title = "C# Scripting",
+      Dim doc = New GH_HTML.GH_HtmlFormatter() With {.Title = "C# Scripting",
                                                    .Description = C_DESCRIPTION,
                                                    .ContactURI = "contact@plugin-support.example"}
       doc.AddRemark(C_REMARK_TYPEHINT)

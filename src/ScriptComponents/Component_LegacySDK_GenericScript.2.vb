@@ -615,7 +615,7 @@ Namespace ScriptComponents
                 If cursor_set Then
                     If Language = GH_ScriptLanguage.VB Then
                         Instances.CursorServer.AttachCursor(Instances.ActiveCanvas, "GH_VB")
-                    ElseIf Language = GH_ScriptLanguage.CS Then
+                    ElseIf Language = GH_ScriptLanguage.CSharp Then
                         Instances.CursorServer.AttachCursor(Instances.ActiveCanvas, "GH_CS")
                     End If
                     cursor_set = False
