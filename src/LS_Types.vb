@@ -14,7 +14,7 @@ Imports RMA.OpenNURBS
 Public Class LS_OnXFormHint : Implements IGH_TypeHint
   Public ReadOnly Property TypeName As String Implements Grasshopper.Kernel.Parameters.IGH_TypeHint.TypeName
     Get
-      Return "OnXForm"
+      Return "OnXform"
     End Get
   End Property
 

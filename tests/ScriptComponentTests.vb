@@ -77,13 +77,13 @@ Public Class ScriptComponentTests
     Dim comp = Reopen(Of Component_LegacyCS_Script)("    A = x.GetType().Name + "" "" + y.GetType().Name + "" "" + y.Count + "" "" + (y[0] + y[1]);")
     Dim x = DirectCast(comp.Params.Input(0), Param_ScriptVariable)
     Dim y = DirectCast(comp.Params.Input(1), Param_ScriptVariable)
-    x.TypeHint = x.Hints.OfType(Of LS_On3dPointHint)().Single()
+    x.TypeHint = x.Hints.OfType(Of LS_OnXFormHint)().Single()
     y.TypeHint = y.Hints.Single(Function(h) h.TypeName = "int")
     y.Access = GH_ParamAccess.list
-    SetInput(comp, 0, New Rhino.Geometry.Point3d(1, 2, 3))
+    SetInput(comp, 0, New Rhino.Geometry.Transform())
     SetInput(comp, 1, 4.0, 5.0)
     comp.ComputeData()
     Assert.Empty(comp.RuntimeMessages)
-    Assert.Equal({"On3dPoint List`1 2 9"}, Output(comp, 1))
+    Assert.Equal({"OnXform List`1 2 9"}, Output(comp, 1))
   End Sub
 End Class
