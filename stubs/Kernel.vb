@@ -81,8 +81,6 @@ Namespace Grasshopper.Kernel
     Public Property Name As String
     Public Property NickName As String
     Public Property Description As String
-    Public ReadOnly Property Category As String
-    Public ReadOnly Property SubCategory As String
     Public ReadOnly Property Params As New GH_ComponentParamServer
     ''' <summary>Every runtime message of the last solution, in order.</summary>
     Public ReadOnly Property RuntimeMessages As New List(Of KeyValuePair(Of GH_RuntimeMessageLevel, String))
@@ -92,8 +90,6 @@ Namespace Grasshopper.Kernel
       Me.Name = name
       Me.NickName = nickname
       Me.Description = description
-      Me.Category = category
-      Me.SubCategory = subcategory
       RegisterInputParams(New GH_InputParamManager(Me))
       RegisterOutputParams(New GH_OutputParamManager(Me))
       CreateAttributes()

@@ -4,7 +4,11 @@ Imports Grasshopper.Kernel.Data
 ''' <summary>The host's part for the tests: reopen a component with a script, feed it, solve it.</summary>
 Friend Module Host
   Friend Function Reopen(Of T As {GH_Component, New})(source As String, Optional extra As String = Nothing) As T
-    Dim comp As New T()
+    Return DirectCast(Reopen(GetType(T), source, extra), T)
+  End Function
+
+  Friend Function Reopen(kind As Type, source As String, Optional extra As String = Nothing) As GH_Component
+    Dim comp = DirectCast(Activator.CreateInstance(kind), GH_Component)
     Dim chunk As New GH_IO.Serialization.GH_Chunk()
     chunk.SetString("ScriptSource", source)
     If extra IsNot Nothing Then chunk.SetString("AdditionalSource", extra)

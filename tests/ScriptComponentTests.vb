@@ -6,19 +6,11 @@ Imports LegacyScriptComponents
 Imports LegacyScriptComponents.ScriptComponents
 
 Public Class ScriptComponentTests
-  <Fact>
-  Public Sub CSharpScriptRunsOnItsInputs()
-    Dim comp = Reopen(Of Component_LegacyCS_Script)("    Print(""x={0} y={1}"", x, y);" & vbLf & "    A = (double)x * (double)y;")
-    SetInput(comp, 0, 2.0, 4.0)
-    SetInput(comp, 1, 3.0)
-    comp.ComputeData()
-    Assert.Equal(New Object() {6.0, 12.0}, Output(comp, 1))
-    Assert.Equal(New Object() {"x=2 y=3", "x=4 y=3"}, Output(comp, 0))
-  End Sub
-
-  <Fact>
-  Public Sub VBScriptRunsOnItsInputs()
-    Dim comp = Reopen(Of Component_LegacyVB_Script)("    Print(""x={0} y={1}"", x, y)" & vbLf & "    A = x * y")
+  <Theory>
+  <InlineData(GetType(Component_LegacyCS_Script), "    Print(""x={0} y={1}"", x, y);" & vbLf & "    A = (double)x * (double)y;")>
+  <InlineData(GetType(Component_LegacyVB_Script), "    Print(""x={0} y={1}"", x, y)" & vbLf & "    A = x * y")>
+  Public Sub ScriptRunsOnItsInputs(kind As Type, source As String)
+    Dim comp = Reopen(kind, source)
     SetInput(comp, 0, 2.0, 4.0)
     SetInput(comp, 1, 3.0)
     comp.ComputeData()
@@ -45,13 +37,9 @@ Public Class ScriptComponentTests
   <InlineData(GetType(Component_LegacyCS_Script), "    // one", "    A = undefinedName;", "    throw new InvalidOperationException(""boom"");")>
   <InlineData(GetType(Component_LegacyVB_Script), "    '' one", "    A = undefinedName", "    Throw New InvalidOperationException(""boom"")")>
   Public Sub CompileErrorsAndExceptionsCarryTheirLine(kind As Type, filler As String, bad As String, throws As String)
-    Dim compile = DirectCast(Activator.CreateInstance(kind), GH_Component)
     Dim lines As New List(Of Integer)
     For Each source In {bad, filler & vbLf & filler & vbLf & bad}
-      compile = DirectCast(Activator.CreateInstance(kind), GH_Component)
-      Dim chunk As New GH_IO.Serialization.GH_Chunk()
-      chunk.SetString("ScriptSource", source)
-      compile.Read(chunk)
+      Dim compile = Reopen(kind, source)
       compile.ComputeData()
       Dim errors = Messages(compile, GH_RuntimeMessageLevel.Error)
       Dim message = Assert.Single(errors, Function(m) m.Contains("undefinedName"))
@@ -61,10 +49,7 @@ Public Class ScriptComponentTests
     Next
     Assert.Equal(lines(0) + 2, lines(1))
 
-    Dim run = DirectCast(Activator.CreateInstance(kind), GH_Component)
-    Dim reader As New GH_IO.Serialization.GH_Chunk()
-    reader.SetString("ScriptSource", throws)
-    run.Read(reader)
+    Dim run = Reopen(kind, throws)
     run.ComputeData()
     Dim out = CStr(Assert.Single(Output(run, 0)))
     Assert.StartsWith("error: boom (line: ", out)
