@@ -576,11 +576,14 @@ Namespace Grasshopper.Kernel.Parameters.Hints
   ''' <summary>A hint that converts plain values for one script language.</summary>
   Public MustInherit Class GH_ValueHint
     Implements IGH_TypeHint
+    Protected Shared ReadOnly Invariant As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
     Private ReadOnly m_name As String
     Private ReadOnly m_id As Guid
-    Protected Sub New(name As String, id As String)
+    Private ReadOnly m_convert As Func(Of Object, Object)
+    Protected Sub New(name As String, id As String, convert As Func(Of Object, Object))
       m_name = name
       m_id = New Guid(id)
+      m_convert = convert
     End Sub
     Public ReadOnly Property TypeName As String Implements IGH_TypeHint.TypeName
       Get
@@ -592,116 +595,80 @@ Namespace Grasshopper.Kernel.Parameters.Hints
         Return m_id
       End Get
     End Property
-    Protected MustOverride Function Convert(data As Object) As Object
     Public Function Cast(data As Object, ByRef target As Object) As Boolean Implements IGH_TypeHint.Cast
       If data Is Nothing Then Return False
       Try
-        target = Convert(data)
+        target = m_convert(data)
         Return target IsNot Nothing
       Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is OverflowException
         Return False
       End Try
     End Function
   End Class
-
   Public Class GH_HintSeparator
     Inherits GH_ValueHint
     Public Sub New()
-      MyBase.New(String.Empty, "{7a4c2d1e-0000-4b00-9000-000000000001}")
+      MyBase.New(String.Empty, "{7a4c2d1e-0000-4b00-9000-000000000001}", Function(d) Nothing)
     End Sub
-    Protected Overrides Function Convert(data As Object) As Object
-      Return Nothing
-    End Function
   End Class
   Public Class GH_BooleanHint_VB
     Inherits GH_ValueHint
     Public Sub New()
-      Me.New("Boolean", "{7a4c2d1e-0000-4b00-9000-000000000002}")
+      MyBase.New("Boolean", "{7a4c2d1e-0000-4b00-9000-000000000002}", Function(d) Convert.ToBoolean(d, Invariant))
     End Sub
-    Protected Sub New(name As String, id As String)
-      MyBase.New(name, id)
-    End Sub
-    Protected Overrides Function Convert(data As Object) As Object
-      Return System.Convert.ToBoolean(data, Globalization.CultureInfo.InvariantCulture)
-    End Function
   End Class
   Public Class GH_BooleanHint_CS
-    Inherits GH_BooleanHint_VB
+    Inherits GH_ValueHint
     Public Sub New()
-      MyBase.New("bool", "{7a4c2d1e-0000-4b00-9000-000000000003}")
+      MyBase.New("bool", "{7a4c2d1e-0000-4b00-9000-000000000003}", Function(d) Convert.ToBoolean(d, Invariant))
     End Sub
   End Class
   Public Class GH_IntegerHint_VB
     Inherits GH_ValueHint
     Public Sub New()
-      Me.New("Integer", "{7a4c2d1e-0000-4b00-9000-000000000004}")
+      MyBase.New("Integer", "{7a4c2d1e-0000-4b00-9000-000000000004}", Function(d) Convert.ToInt32(d, Invariant))
     End Sub
-    Protected Sub New(name As String, id As String)
-      MyBase.New(name, id)
-    End Sub
-    Protected Overrides Function Convert(data As Object) As Object
-      Return System.Convert.ToInt32(data, Globalization.CultureInfo.InvariantCulture)
-    End Function
   End Class
   Public Class GH_IntegerHint_CS
-    Inherits GH_IntegerHint_VB
+    Inherits GH_ValueHint
     Public Sub New()
-      MyBase.New("int", "{7a4c2d1e-0000-4b00-9000-000000000005}")
+      MyBase.New("int", "{7a4c2d1e-0000-4b00-9000-000000000005}", Function(d) Convert.ToInt32(d, Invariant))
     End Sub
   End Class
   Public Class GH_DoubleHint_VB
     Inherits GH_ValueHint
     Public Sub New()
-      Me.New("Double", "{7a4c2d1e-0000-4b00-9000-000000000006}")
+      MyBase.New("Double", "{7a4c2d1e-0000-4b00-9000-000000000006}", Function(d) Convert.ToDouble(d, Invariant))
     End Sub
-    Protected Sub New(name As String, id As String)
-      MyBase.New(name, id)
-    End Sub
-    Protected Overrides Function Convert(data As Object) As Object
-      Return System.Convert.ToDouble(data, Globalization.CultureInfo.InvariantCulture)
-    End Function
   End Class
   Public Class GH_DoubleHint_CS
-    Inherits GH_DoubleHint_VB
+    Inherits GH_ValueHint
     Public Sub New()
-      MyBase.New("double", "{7a4c2d1e-0000-4b00-9000-000000000007}")
+      MyBase.New("double", "{7a4c2d1e-0000-4b00-9000-000000000007}", Function(d) Convert.ToDouble(d, Invariant))
     End Sub
   End Class
   Public Class GH_StringHint_VB
     Inherits GH_ValueHint
     Public Sub New()
-      Me.New("String", "{7a4c2d1e-0000-4b00-9000-000000000008}")
+      MyBase.New("String", "{7a4c2d1e-0000-4b00-9000-000000000008}", Function(d) Convert.ToString(d, Invariant))
     End Sub
-    Protected Sub New(name As String, id As String)
-      MyBase.New(name, id)
-    End Sub
-    Protected Overrides Function Convert(data As Object) As Object
-      Return System.Convert.ToString(data, Globalization.CultureInfo.InvariantCulture)
-    End Function
   End Class
   Public Class GH_StringHint_CS
-    Inherits GH_StringHint_VB
+    Inherits GH_ValueHint
     Public Sub New()
-      MyBase.New("string", "{7a4c2d1e-0000-4b00-9000-000000000009}")
+      MyBase.New("string", "{7a4c2d1e-0000-4b00-9000-000000000009}", Function(d) Convert.ToString(d, Invariant))
     End Sub
   End Class
   Public Class GH_DateTimeHint
     Inherits GH_ValueHint
     Public Sub New()
-      MyBase.New("DateTime", "{7a4c2d1e-0000-4b00-9000-00000000000a}")
+      MyBase.New("DateTime", "{7a4c2d1e-0000-4b00-9000-00000000000a}", Function(d) Convert.ToDateTime(d, Invariant))
     End Sub
-    Protected Overrides Function Convert(data As Object) As Object
-      Return System.Convert.ToDateTime(data, Globalization.CultureInfo.InvariantCulture)
-    End Function
   End Class
   Public Class GH_ColorHint
     Inherits GH_ValueHint
     Public Sub New()
-      MyBase.New("Color", "{7a4c2d1e-0000-4b00-9000-00000000000b}")
+      MyBase.New("Color", "{7a4c2d1e-0000-4b00-9000-00000000000b}", Function(d) If(TypeOf d Is Color, d, Color.FromName(Convert.ToString(d, Invariant))))
     End Sub
-    Protected Overrides Function Convert(data As Object) As Object
-      If TypeOf data Is Color Then Return data
-      Return Color.FromName(System.Convert.ToString(data, Globalization.CultureInfo.InvariantCulture))
-    End Function
   End Class
 End Namespace
