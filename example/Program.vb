@@ -63,16 +63,16 @@ Module Program
     Return 0
   End Function
 
-  ''' <summary>A number, true/false, a point x,y,z, or a polyline curve of points separated by spaces.</summary>
+  ''' <summary>A number, true/false, a point x,y,z, a polyline curve of points separated by spaces, or text.</summary>
   Private Function Parse(text As String) As Object
     Dim number As Double
     If Double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, number) Then Return number
     Dim flag As Boolean
     If Boolean.TryParse(text, flag) Then Return flag
-    Dim points = text.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries).Select(AddressOf ParsePoint).ToList()
-    If points.Count > 1 Then Return New PolylineCurve(points)
-    If points.Count = 1 AndAlso text.Split(","c).Length = 3 Then Return points(0)
-    Return text
+    Dim parts = text.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+    If parts.Length = 0 OrElse parts.Any(Function(p) p.Split(","c).Length <> 3) Then Return text
+    Dim points = parts.Select(AddressOf ParsePoint).ToList()
+    Return If(points.Count = 1, CObj(points(0)), New PolylineCurve(points))
   End Function
 
   Private Function ParsePoint(text As String) As Point3d
