@@ -7,8 +7,8 @@ Imports LegacyScriptComponents.ScriptComponents
 
 Public Class ScriptComponentTests
   <Theory>
-  <InlineData(GetType(Component_LegacyCS_Script), "    Print(""x={0} y={1}"", x, y);" & vbLf & "    A = (double)x * (double)y;")>
-  <InlineData(GetType(Component_LegacyVB_Script), "    Print(""x={0} y={1}"", x, y)" & vbLf & "    A = x * y")>
+  <InlineData(GetType(Component_LegacyCS_Script), "    Print(""x={0} y={1}"", x, y);" & vbLf & "    A = (double)x * (double)y + (app.ActiveDoc() == doc ? 0 : 1);")>
+  <InlineData(GetType(Component_LegacyVB_Script), "    Print(""x={0} y={1}"", x, y)" & vbLf & "    A = x * y + If(app.ActiveDoc() Is doc, 0, 1)")>
   Public Sub ScriptRunsOnItsInputs(kind As Type, source As String)
     Dim comp = Reopen(kind, source)
     SetInput(comp, 0, 2.0, 4.0)
