@@ -143,11 +143,14 @@ Namespace Grasshopper.Kernel
     End Sub
 
     Public Sub ExpireSolution(recompute As Boolean)
+      If recompute Then
+        ComputeData()
+        Return
+      End If
       For Each p In Params.Output
         p.ClearData()
       Next
       RuntimeMessages.Clear()
-      If recompute Then ComputeData()
     End Sub
 
     ''' <summary>
@@ -155,10 +158,7 @@ Namespace Grasshopper.Kernel
     ''' are handed on whole, and SolveInstance runs once per iteration.
     ''' </summary>
     Public Sub ComputeData()
-      For Each p In Params.Output
-        p.ClearData()
-      Next
-      RuntimeMessages.Clear()
+      ExpireSolution(False)
       Dim count = 1
       For Each p In Params.Input
         If p.VolatileDataCount = 0 Then p.CollectDefaults()
