@@ -55,6 +55,12 @@ Public Class ParameterAndFileTests
     reopened.ComputeData()
     Assert.Empty(reopened.RuntimeMessages)
     Assert.Equal(New Object() {8.0}, Output(reopened, 1))
+
+    Dim changed As New GH_Chunk()
+    changed.SetString("ScriptSource", "    A = x + 1")
+    reopened.Read(changed)
+    reopened.ComputeData()
+    Assert.Equal(New Object() {5.0}, Output(reopened, 1))
   End Sub
 
   <Fact>

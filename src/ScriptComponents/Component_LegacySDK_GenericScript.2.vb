@@ -579,9 +579,9 @@ Namespace ScriptComponents
             Dim r = saveform.ShowDialog(Instances.DocumentEditor)
             If r = System.Windows.Forms.DialogResult.OK Then
                 Try
-                    Dim sw As New IO.StreamWriter(saveform.FileName)
-                    sw.Write(Code)
-                    sw.Close()
+                    Using sw As New IO.StreamWriter(saveform.FileName)
+                        sw.Write(Code)
+                    End Using
                     Rhino.RhinoApp.WriteLine(SourceCodeProductName & " code written to: " & saveform.FileName)
                 Catch ex As Exception
                     Rhino.RhinoApp.WriteLine(SourceCodeProductName & " code could not be written...")
@@ -608,10 +608,11 @@ Namespace ScriptComponents
                 Return
             End If
 
+            Static cursor_set As Boolean = True
             If activate = False Then
                 Instances.CursorServer.ResetCursor(Instances.ActiveCanvas)
+                cursor_set = True
             Else
-                Static cursor_set As Boolean = True
                 If cursor_set Then
                     If Language = GH_ScriptLanguage.VB Then
                         Instances.CursorServer.AttachCursor(Instances.ActiveCanvas, "GH_VB")
@@ -836,10 +837,10 @@ Namespace ScriptComponents
 
                 'Update parameters ====================================================================
                 Params.OnParametersChanged()
-
-                'Set Expired
-                m_assembly_expired = True
             End If
+
+            'Set Expired
+            m_assembly_expired = True
             Return MyBase.Read(reader)
         End Function
 
