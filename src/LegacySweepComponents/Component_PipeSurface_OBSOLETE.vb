@@ -377,7 +377,10 @@ Namespace LegacySweepComponents
         Dim cParam As Double
         ' tA comes back in rParam and tB in cParam, so cParam is the parameter on the rail spline.
         ' One is appended per kept section, in section order.
-        Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(nc, spline, rParam, cParam, d, pings)
+        If (Not Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(nc, spline, rParam, cParam, d, pings)) Then
+          Me.AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "The section/rail cp param could not be found")
+          Return
+        End If
         ' Needing more than 20 of the 100 allowed passes only warns; the parameter found is still
         ' used.
         If (pings > 20) Then
@@ -419,7 +422,9 @@ Namespace LegacySweepComponents
 
         Dim outCrvs As New List(Of Brep)()
         For Each c In sw0Crvs
-          outCrvs.Add(Interop.FromOnBrep(c))
+          Dim br As Brep = Interop.FromOnBrep(c)
+          If (br Is Nothing) Then Continue For
+          outCrvs.Add(br)
         Next
 
         ' Do another trim pass to clean things up

@@ -59,7 +59,7 @@ Namespace LegacySweepComponents
       sweeprail1.Append(Rhino.Runtime.Interop.ToOnCurve(ghRail1.Value))
       sweeprail2.Append(Rhino.Runtime.Interop.ToOnCurve(ghRail2.Value))
 
-      ' An invalid rail only raises a warning, and the sweep is still attempted with it.
+      ' An invalid rail only raises a warning here; the sections must still be placed on it below.
       If Not sweeprail1.IsValid Then
         AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "MRhinoPolyEdge1 is invalid")
       End If
@@ -97,14 +97,20 @@ Namespace LegacySweepComponents
 
         ' Each section appends exactly one t2 to each rail's parameter list, in section order. The
         ' second call overwrites t1, maxdist and maxits.
-        Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(m_section, sweeprail1, t1, t2, maxdist, maxits)
+        If Not Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(m_section, sweeprail1, t1, t2, maxdist, maxits) Then
+          AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "The section/rail cp param could not be found")
+          Exit Sub
+        End If
         ' Needing more than 20 iterations only warns, and the found parameter is still used.
         If maxits > 20 Then
           AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, maxits & " iterations were required to find the section/rail cp param")
         End If
         sweepArgs.m_rail_params(0).Append(t2)
 
-        Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(m_section, sweeprail2, t1, t2, maxdist, maxits)
+        If Not Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(m_section, sweeprail2, t1, t2, maxdist, maxits) Then
+          AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "The section/rail cp param could not be found")
+          Exit Sub
+        End If
         If maxits > 20 Then
           AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, maxits & " iterations were required to find the section/rail cp param")
         End If
@@ -137,7 +143,9 @@ Namespace LegacySweepComponents
         Else
           Dim gh_breps As New List(Of Brep)()
           For Each brep As OnBrep In ouput_breps
-            gh_breps.Add(Rhino.Runtime.Interop.FromOnBrep(brep))
+            Dim gh_brep As Brep = Rhino.Runtime.Interop.FromOnBrep(brep)
+            If gh_brep Is Nothing Then Continue For
+            gh_breps.Add(gh_brep)
           Next
           For Each gh_brep As Brep In gh_breps
             ' Kinky faces are split on every converted Brep before output.
