@@ -73,13 +73,13 @@ Namespace LegacySweepComponents
       args.m_miter_type = 1
       args.m_simplify = 0
       args.m_style = 0
-      Dim sw0Crvs As OnBrep() = Nothing
-      If (RhUtil.RhinoSweep1(args, sw0Crvs)) Then
-        Dim outCrvs As New List(Of Brep)()
-        For Each c In sw0Crvs
-          outCrvs.Add(Interop.FromOnBrep(c))
+      Dim sweptBreps As OnBrep() = Nothing
+      If (RhUtil.RhinoSweep1(args, sweptBreps)) Then
+        Dim outBreps As New List(Of Brep)()
+        For Each c In sweptBreps
+          outBreps.Add(Interop.FromOnBrep(c))
         Next
-        DA.SetDataList(0, outCrvs)
+        DA.SetDataList(0, outBreps)
       Else
         AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Pipe operation failed")
       End If
@@ -412,27 +412,27 @@ Namespace LegacySweepComponents
       End If
       args.m_simplify = 0
       args.m_style = 0
-      Dim sw0Crvs As OnBrep() = Nothing
+      Dim sweptBreps As OnBrep() = Nothing
 
-      If (RhUtil.RhinoSweep1(args, sw0Crvs)) Then
-        If (sw0Crvs Is Nothing) Then
+      If (RhUtil.RhinoSweep1(args, sweptBreps)) Then
+        If (sweptBreps Is Nothing) Then
           Me.AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Sweep1 operation failed")
           Return
         End If
 
-        Dim outCrvs As New List(Of Brep)()
-        For Each c In sw0Crvs
+        Dim outBreps As New List(Of Brep)()
+        For Each c In sweptBreps
           Dim br As Brep = Interop.FromOnBrep(c)
           If (br Is Nothing) Then Continue For
-          outCrvs.Add(br)
+          outBreps.Add(br)
         Next
 
         ' Do another trim pass to clean things up
-        For Each b As Brep In outCrvs
+        For Each b As Brep In outBreps
           Call b.Faces.SplitKinkyFaces()
         Next
 
-        DA.SetDataList(0, outCrvs)
+        DA.SetDataList(0, outBreps)
       Else
         Me.AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Sweep1 operation failed")
       End If

@@ -87,8 +87,8 @@ Namespace LegacySweepComponents
         If ghSection Is Nothing Then
           Continue For
         End If
-        Dim m_section As OnCurve = Rhino.Runtime.Interop.ToOnCurve(ghSection.Value)
-        sectionCurves.Add(m_section)
+        Dim section As OnCurve = Rhino.Runtime.Interop.ToOnCurve(ghSection.Value)
+        sectionCurves.Add(section)
 
         Dim t1 As Double
         Dim t2 As Double
@@ -97,7 +97,7 @@ Namespace LegacySweepComponents
 
         ' Each section appends exactly one t2 to each rail's parameter list, in section order. The
         ' second call overwrites t1, maxdist and maxits.
-        If Not Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(m_section, sweeprail1, t1, t2, maxdist, maxits) Then
+        If Not Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(section, sweeprail1, t1, t2, maxdist, maxits) Then
           AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "The section/rail cp param could not be found")
           Exit Sub
         End If
@@ -107,7 +107,7 @@ Namespace LegacySweepComponents
         End If
         sweepArgs.m_rail_params(0).Append(t2)
 
-        If Not Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(m_section, sweeprail2, t1, t2, maxdist, maxits) Then
+        If Not Component_Sweep1Surface_OBSOLETE.CurveCPCP_Simple(section, sweeprail2, t1, t2, maxdist, maxits) Then
           AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "The section/rail cp param could not be found")
           Exit Sub
         End If
@@ -134,15 +134,15 @@ Namespace LegacySweepComponents
       sweepArgs.m_bSimpleSweep = False
       sweepArgs.m_bSameHeight = bSameHeight
 
-      Dim ouput_breps As OnBrep() = Nothing
+      Dim output_breps As OnBrep() = Nothing
 
       ' A True result with a null array is still reported as a failure.
-      If RhUtil.RhinoSweep2(sweepArgs, ouput_breps) Then
-        If ouput_breps Is Nothing Then
+      If RhUtil.RhinoSweep2(sweepArgs, output_breps) Then
+        If output_breps Is Nothing Then
           AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Sweep2 operation failed")
         Else
           Dim gh_breps As New List(Of Brep)()
-          For Each brep As OnBrep In ouput_breps
+          For Each brep As OnBrep In output_breps
             Dim gh_brep As Brep = Rhino.Runtime.Interop.FromOnBrep(brep)
             If gh_brep Is Nothing Then Continue For
             gh_breps.Add(gh_brep)

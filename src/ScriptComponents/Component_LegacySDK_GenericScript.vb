@@ -370,8 +370,8 @@ Namespace ScriptComponents
             ' Each user reference path is registered with the Rhino assembly resolver so the
             ' compiled script can load it at run time.
             If m_script.m_ref_assemblies IsNot Nothing Then
-                For Each kvp In m_script.m_ref_assemblies
-                    Rhino.Runtime.AssemblyResolver.AddSearchFile(kvp)
+                For Each assembly_path In m_script.m_ref_assemblies
+                    Rhino.Runtime.AssemblyResolver.AddSearchFile(assembly_path)
                 Next
             End If
 #End Region
@@ -482,18 +482,18 @@ Namespace ScriptComponents
 
             'additional references specified by the user
             If m_script.m_ref_assemblies IsNot Nothing Then
-                For Each kvp In m_script.m_ref_assemblies
+                For Each assembly_path In m_script.m_ref_assemblies
                     ' Missing files are skipped silently. A file that cannot be loaded as an
                     ' assembly is traced and left out, and the compile goes on without it.
-                    If Not IO.File.Exists(kvp) Then
+                    If Not IO.File.Exists(assembly_path) Then
                         Continue For
                     End If
                     Try
-                        Dim ass = Reflection.Assembly.LoadFile(kvp)
-                        res.ReferencedAssemblies.Add(kvp)
+                        Dim ass = Reflection.Assembly.LoadFile(assembly_path)
+                        res.ReferencedAssemblies.Add(assembly_path)
                     Catch ex As Exception
                         Dim id = New Guid("{2076F3D4-5316-4c1f-8546-4667B9B1F916}")
-                        Tracing.Assert(id, "Referenced Assembly failed to load: " & kvp)
+                        Tracing.Assert(id, "Referenced Assembly failed to load: " & assembly_path)
                     End Try
                 Next
             End If
