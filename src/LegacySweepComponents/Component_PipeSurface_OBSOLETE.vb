@@ -289,8 +289,7 @@ Namespace LegacySweepComponents
       End If
 
       'Join the breps
-      Dim joined As OnBrep = RhUtil.RhinoJoinBreps(breps.ToArray(), DocumentTolerance())
-      Return joined
+      Return RhUtil.RhinoJoinBreps(breps.ToArray(), DocumentTolerance())
     End Function
 
     Public Overrides ReadOnly Property Exposure() As GH_Exposure

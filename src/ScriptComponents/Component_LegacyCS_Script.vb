@@ -240,8 +240,7 @@ Namespace ScriptComponents
           t = My.Resources.CS_InputParam_Template
         Else
           ' This fixed id tags the assert so it can be recognised in Grasshopper's trace output.
-          Dim msg = New Guid("{A19D1222-F009-46c6-8DB4-70390DF4D1C4}")
-          Grasshopper.Tracing.Assert(msg, "Invalid Parameter Access flag. Source code generation failed.")
+          Grasshopper.Tracing.Assert(New Guid("{A19D1222-F009-46c6-8DB4-70390DF4D1C4}"), "Invalid Parameter Access flag. Source code generation failed.")
           Return String.Empty
         End If
 

@@ -521,9 +521,9 @@ Namespace ScriptComponents
             Dim item = GH_DocumentObject.Menu_AppendItem(menu, "Edit Source…", AddressOf Menu_EditClicked)
             item.Font = GH_FontServer.NewFont(item.Font, FontStyle.Bold)
 
-            ' The last argument 0 disables Export Source when the source is empty or still the
+            ' The last argument disables Export Source when the source is empty or still the
             ' default code.
-            GH_DocumentObject.Menu_AppendItem(menu, "Export Source…", AddressOf Menu_SourceCodeClicked, CInt(If(String.IsNullOrEmpty(m_script.m_source) OrElse m_script.m_source = DefaultCode, 0, 1)))
+            GH_DocumentObject.Menu_AppendItem(menu, "Export Source…", AddressOf Menu_SourceCodeClicked, Not (String.IsNullOrEmpty(m_script.m_source) OrElse m_script.m_source = DefaultCode))
 
             GH_DocumentObject.Menu_AppendSeparator(menu)
             GH_DocumentObject.Menu_AppendItem(menu, "Referenced Assemblies…", AddressOf Menu_RefAssembliesClicked)
